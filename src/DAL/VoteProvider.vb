@@ -22,7 +22,7 @@ Public Class VoteProvider
         parameters(0).Value = v.ArticleID
         ' Float is a fixed 8-byte type, so the size 4 given here is ignored.
         parameters(1) = New SqlParameter("@Votes", SqlDbType.Float, 4)
-        parameters(1).Value = v.am
+        parameters(1).Value = v.Votes
         parameters(2) = New SqlParameter("@TotalRating", SqlDbType.Int, 4)
         parameters(2).Value = v.TotalRating
         Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "Melnovel_ArticleVote_Create", parameters)
