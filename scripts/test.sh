@@ -4,7 +4,7 @@
 set -eu
 root=$(cd "$(dirname "$0")/.." && pwd)
 cd "$root"
-dotnet build stubs/SqlServerStandIn -c Release -nologo -v q
+[ -d stubs/SqlServerStandIn ] && dotnet build stubs/SqlServerStandIn -c Release -nologo -v q
 dotnet build tests -c Release -nologo -v q
 runner=$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe)
 cd tests/bin/Release/net48

@@ -30,7 +30,7 @@ for f in "$root"/src/Database/*.sql; do
 done
 mono "$root/stubs/SqlServerStandIn/bin/Release/net48/SqlServerStandIn.exe" >"$run/standin.log" 2>&1 &
 standin=$!
-for _ in $(seq 60); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 1; done
+for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 1; done
 FENLAREN_DB_SOCKET="$sock" "$@"
 rc=$?
 [ "${FENLAREN_SHOW_LOGS:-}" ] && cat "$run/standin.log"
