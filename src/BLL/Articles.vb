@@ -453,7 +453,7 @@ Namespace BLL
                 Me.TitleNone = p("TitleNone").ToString()
                 Me.ArticlePath = p("ArticlePath").ToString()
                 Me.Price = p("Price").ToString()
-                Dim bodyPath As String = Configs.ArticleFile & "ListFile\" & CreatedDate.Year.ToString() & "\" & CreatedDate.Month.ToString & "\" & CreatedDate.Day.ToString & "\" & Me.ArticlesId.ToString & ".xml"
+                Dim bodyPath As String = Configs.ArticleFile & "ListFile/" & CreatedDate.Year.ToString() & "/" & CreatedDate.Month.ToString & "/" & CreatedDate.Day.ToString & "/" & Me.ArticlesId.ToString & ".xml"
                 If File.Exists(bodyPath) Then
                     Dim Xdoc As New XmlDocument
                     Dim NodeList As XmlNodeList
@@ -488,7 +488,7 @@ Namespace BLL
                 Me.ArticlePath = p("ArticlePath").ToString()
                 Me.IsTopPage = Boolean.Parse(p("IsTopPage").ToString())
                 Me.IsVote = Boolean.Parse(p("IsVote").ToString())
-                Dim bodyPath As String = Configs.ArticleFile & "ListFile\" & CreatedDate.Year.ToString() & "\" & CreatedDate.Month.ToString & "\" & CreatedDate.Day.ToString & "\" & Me.ArticlesId.ToString & ".xml"
+                Dim bodyPath As String = Configs.ArticleFile & "ListFile/" & CreatedDate.Year.ToString() & "/" & CreatedDate.Month.ToString & "/" & CreatedDate.Day.ToString & "/" & Me.ArticlesId.ToString & ".xml"
                 If File.Exists(bodyPath) Then
                     Dim Xdoc As New XmlDocument
                     Dim NodeList As XmlNodeList
@@ -720,7 +720,7 @@ Namespace BLL
         End Function
 
         Public Sub ReadXmlbyId(ByVal id As String, ByVal day As String, ByVal month As String, ByVal year As String)
-            Dim bodyPath As String = Configs.ArticleFile & "ListFile\" & year & "\" & month & "\" & day & "\" & id & ".xml"
+            Dim bodyPath As String = Configs.ArticleFile & "ListFile/" & year & "/" & month & "/" & day & "/" & id & ".xml"
             If File.Exists(bodyPath) Then
                 Dim Xdoc As XDocument = XDocument.Load(bodyPath)
                 Dim x = From b In Xdoc.Descendants("Article") Select ArticlesID = b.Element("ArticlesID").Value, Title = b.Element("Title").Value, Body = b.Element("Body").Value, CommentEnabled = Boolean.Parse(b.Element("CommentEnabled").Value), ViewCount = Integer.Parse(b.Element("ViewCount").Value), ReleaseDate = Date.Parse(b.Element("ReleaseDate").Value), TotalComment = Integer.Parse(b.Element("TotalComment").Value), IsMedia = Boolean.Parse(b.Element("IsMedia").Value), IsPicture = Boolean.Parse(b.Element("IsPicture").Value), ArticlePassword = b.Element("ArticlePassword").Value, PostVisible = b.Element("PostVisible").Value, ArticlePath = b.Element("ArticlePath").Value, Approved = Boolean.Parse(b.Element("Approved").Value), ImagePath = b.Element("ImagePath").Value, IsVote = Boolean.Parse(b.Element("IsVote").Value), CategoryId = Integer.Parse(b.Element("CategoryId").Value), ArrayCatID = b.Element("ArrayCatID").Value
@@ -746,11 +746,11 @@ Namespace BLL
         End Sub
 
         Public Sub WriteXmlbyId(ByVal id As Integer, ByVal day As Integer, ByVal month As Integer, ByVal year As Integer, ByVal Body As String, ByVal CategoryID As Integer, ByVal ArrayCatID As String)
-            Dim bodyPath As String = Configs.ArticleFile & "ListFile\" & year.ToString & "\" & month.ToString & "\" & day.ToString & "\"
+            Dim bodyPath As String = Configs.ArticleFile & "ListFile/" & year.ToString & "/" & month.ToString & "/" & day.ToString & "/"
             If Not Directory.Exists(bodyPath) Then
-                Directory.CreateDirectory(Configs.ArticleFile & "ListFile\" & year.ToString & "\" & month.ToString & "\" & day.ToString & "\")
+                Directory.CreateDirectory(Configs.ArticleFile & "ListFile/" & year.ToString & "/" & month.ToString & "/" & day.ToString & "/")
             End If
-            bodyPath = Configs.ArticleFile & "ListFile\" & year.ToString & "\" & month.ToString & "\" & day.ToString & "\" & id.ToString & ".xml"
+            bodyPath = Configs.ArticleFile & "ListFile/" & year.ToString & "/" & month.ToString & "/" & day.ToString & "/" & id.ToString & ".xml"
             Dim writer As XmlTextWriter = New XmlTextWriter(bodyPath, System.Text.Encoding.UTF8)
             writer.WriteStartDocument()
             writer.WriteStartElement("Articles")

@@ -199,7 +199,7 @@ Public Class Pages
                 Me.PagePath = reader("PagePath").ToString
                 Me.PostVisible = Integer.Parse(reader("PostVisible").ToString)
                 Me.PagePassword = reader("PagePassword").ToString
-                Dim xmlPath As String = Configs.PageFile & "ListFile\" & Year(Me.CreatedDate).ToString & "\" & Month(Me.CreatedDate).ToString & "\" & Day(Me.CreatedDate).ToString & "\" & Me.PageID & ".xml"
+                Dim xmlPath As String = Configs.PageFile & "ListFile/" & Year(Me.CreatedDate).ToString & "/" & Month(Me.CreatedDate).ToString & "/" & Day(Me.CreatedDate).ToString & "/" & Me.PageID & ".xml"
                 If File.Exists(xmlPath) Then
                     Dim doc As New XmlDocument
                     doc.XmlResolver = Nothing
@@ -281,8 +281,8 @@ Public Class Pages
                 Case "09"
                     dDay = "9"
             End Select
-            Dim xmlPath As String = Configs.PageFile & "ListFile\" & dYear & "\" & dMonth & "\" & dDay & "\" & PageID & ".xml"
-            If IsUnderFolder(Configs.PageFile & "ListFile\", xmlPath) AndAlso File.Exists(xmlPath) Then
+            Dim xmlPath As String = Configs.PageFile & "ListFile/" & dYear & "/" & dMonth & "/" & dDay & "/" & PageID & ".xml"
+            If IsUnderFolder(Configs.PageFile & "ListFile/", xmlPath) AndAlso File.Exists(xmlPath) Then
                 Dim doc As New XmlDocument
                 doc.XmlResolver = Nothing
                 doc.Load(xmlPath)
@@ -331,11 +331,11 @@ Public Class Pages
     Public Sub WriteXMLByID(ByVal ID As String, ByVal day As Integer, ByVal month As Integer, ByVal year As Integer, ByVal Body As String)
         Try
             Dim path As String = ""
-            If Not Directory.Exists(Configs.PageFile & "ListFile\" & year.ToString & "\" & month.ToString & "\" & day.ToString & "\") Then
-                Directory.CreateDirectory(Configs.PageFile & "ListFile\" & year.ToString & "\" & month.ToString & "\" & day.ToString & "\")
+            If Not Directory.Exists(Configs.PageFile & "ListFile/" & year.ToString & "/" & month.ToString & "/" & day.ToString & "/") Then
+                Directory.CreateDirectory(Configs.PageFile & "ListFile/" & year.ToString & "/" & month.ToString & "/" & day.ToString & "/")
             End If
-            path = Configs.PageFile & "ListFile\" & year.ToString & "\" & month.ToString & "\" & day.ToString & "\" & ID & ".xml"
-            If Not IsUnderFolder(Configs.PageFile & "ListFile\", path) Then Return
+            path = Configs.PageFile & "ListFile/" & year.ToString & "/" & month.ToString & "/" & day.ToString & "/" & ID & ".xml"
+            If Not IsUnderFolder(Configs.PageFile & "ListFile/", path) Then Return
             Dim xmlWriter As New XmlTextWriter(path, System.Text.Encoding.UTF8)
             xmlWriter.WriteStartDocument()
             xmlWriter.WriteStartElement("Pages")
