@@ -28,6 +28,7 @@ for f in "$root"/src/Database/*.sql; do
   target=fenlaren; [ "$(basename "$f")" = uploads.sql ] && target=fenlaren_up
   sql "$target" <"$f" || { echo "schema load failed: $f"; exit 1; }
 done
+if [ -n "${FENLAREN_SAMPLE_DATA:-}" ]; then sql fenlaren <"$root/$FENLAREN_SAMPLE_DATA" || exit 1; fi
 mono "$root/stubs/SqlServerStandIn/bin/Release/net48/SqlServerStandIn.exe" >"$run/standin.log" 2>&1 &
 standin=$!
 for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 1; done
