@@ -6,6 +6,8 @@ Imports System.Web
 ''' </summary>
 Public Module WebContext
     Public Function NewRequest(Optional ByVal query As String = "") As HttpContext
+        AppDomain.CurrentDomain.SetData(".appPath", Directory.GetCurrentDirectory())
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
         HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/Default.aspx", query), New HttpResponse(New StringWriter()))
         Return HttpContext.Current
     End Function
