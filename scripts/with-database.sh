@@ -15,7 +15,7 @@ stop() {
 }
 trap stop EXIT
 mariadb-install-db --user=root --datadir="$run/data" --auth-root-authentication-method=normal >"$run/install.log" 2>&1 || { cat "$run/install.log"; exit 1; }
-mariadbd --no-defaults --user=root --datadir="$run/data" --socket="$sock" --bind-address=127.0.0.1 --port=3307 \
+mariadbd --no-defaults --skip-name-resolve --user=root --datadir="$run/data" --socket="$sock" --bind-address=127.0.0.1 --port=3307 \
   --character-set-server=utf8mb4 --collation-server=utf8mb4_general_ci >"$run/mariadb.log" 2>&1 &
 db=$!
 for _ in $(seq 60); do mariadb-admin --socket="$sock" ping >/dev/null 2>&1 && break; sleep 1; done
