@@ -26,7 +26,7 @@ Public Class HomePage
         End If
         If context.Request("page") = "admin" Then
             util.ValidateLogin(context.Request.RawUrl)
-            If context.Response.IsRequestBeingRedirected Then Return
+            If context.Response.StatusCode = 302 Then Return
         End If
 
         Dim categories As New Categories()
