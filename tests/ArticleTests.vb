@@ -145,6 +145,18 @@ Public Class ArticleTests
     End Sub
 
     <Fact>
+    Public Sub WriteArchive_lists_the_months_newest_year_first()
+        Using db As New FenlaRenDataContext
+            db.Melnovel_PostCount_Update("07-1901", 1) : db.Melnovel_PostCount_Update("07-1901", 1)
+            db.Melnovel_PostCount_Update("02-1902", 1)
+        End Using
+        Dim a As New Articles
+        a.WriteArchive()
+        Assert.Matches("Năm 1902</li><li>.*?Tháng 02 \(1 bài\).*Năm 1901</li><li>.*?Tháng 07 \(2 bài\)",
+                       File.ReadAllText(Configs.FolderSaveData & "0afa541d68697b0b25e9b740ee9dab80_Archive.htm"))
+    End Sub
+
+    <Fact>
     Public Sub Rss_feeds_for_the_home_page_and_a_category()
         Dim key = Uid()
         Dim cat = NewCategory("Feed " & key)
