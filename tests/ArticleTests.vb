@@ -1,5 +1,15 @@
 ''' <summary>Rows the article, category and tag tests make, each with a unique name.</summary>
 Friend Module ArticleData
+    ''' <summary>
+    ''' A request context, once the settings are read: Configs read first under a request context
+    ''' finds no appSettings (Mono looks for a web.config) and fails for the whole run.
+    ''' </summary>
+    Sub NewRequestAfterSettings()
+        System.Web.HttpContext.Current = Nothing
+        Dim unused = Configs.SiteID
+        NewRequest()
+    End Sub
+
     Function Uid() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
@@ -34,7 +44,7 @@ End Module
 
 Public Class ArticleTests
     Public Sub New()
-        NewRequest()
+        NewRequestAfterSettings()
     End Sub
 
     <Fact>

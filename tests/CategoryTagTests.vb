@@ -1,6 +1,6 @@
 Public Class CategoryTagTests
     Public Sub New()
-        NewRequest()
+        NewRequestAfterSettings()
     End Sub
 
     <Fact>
