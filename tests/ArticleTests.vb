@@ -1,9 +1,6 @@
-''' <summary>Rows the article, category and tag tests make, each with a unique name.</summary>
+' Rows for the article, category and tag tests, each with a unique name.
 Friend Module ArticleData
-    ''' <summary>
-    ''' A request context, once the settings are read: Configs read first under a request context
-    ''' finds no appSettings (Mono looks for a web.config) and fails for the whole run.
-    ''' </summary>
+    ' Configs first read under a request context finds no appSettings (no web.config here).
     Sub NewRequestAfterSettings()
         System.Web.HttpContext.Current = Nothing
         Dim unused = Configs.SiteID
@@ -14,7 +11,7 @@ Friend Module ArticleData
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
-    ''' <summary>An article (approved, for the top page) released in 2090, so it is the newest.</summary>
+    ' Approved, for the top page, released in 2090 so it is the newest.
     Function NewArticle(ByVal title As String, Optional ByVal approved As Boolean = True, Optional ByVal release As Date = #1/1/2090#) As Articles
         Dim a As New Articles With {.Title = title, .TitleNone = title.Replace(" ", "-"), .Abstract = "About " & title,
             .Approved = approved, .CommentEnabled = True, .IsPicture = True, .IsTopPage = True, .IsVote = True,
@@ -156,7 +153,7 @@ Public Class ArticleTests
 
     <Fact>
     Public Sub WriteArchive_lists_the_months_newest_year_first()
-        Using db As New FenlaRenDataContext
+        Using db As New FenlaRenDataContext(Configs.ConnectionString) ' connectionStrings are not read under a request
             db.Melnovel_PostCount_Update("07-1901", 1) : db.Melnovel_PostCount_Update("07-1901", 1)
             db.Melnovel_PostCount_Update("02-1902", 1)
         End Using
