@@ -1,12 +1,5 @@
 ' Rows for the article, category and tag tests, each with a unique name.
 Friend Module ArticleData
-    ' Configs first read under a request context finds no appSettings (no web.config here).
-    Sub NewRequestAfterSettings()
-        System.Web.HttpContext.Current = Nothing
-        Dim unused = Configs.SiteID
-        NewRequest()
-    End Sub
-
     Function Uid() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
@@ -41,7 +34,7 @@ End Module
 
 Public Class ArticleTests
     Public Sub New()
-        NewRequestAfterSettings()
+        NewRequest()
     End Sub
 
     <Fact>

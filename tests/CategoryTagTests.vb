@@ -1,6 +1,6 @@
 Public Class CategoryTagTests
     Public Sub New()
-        NewRequestAfterSettings()
+        NewRequest()
     End Sub
 
     <Fact>
