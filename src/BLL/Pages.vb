@@ -223,7 +223,7 @@ Public Class Pages
                 Me.PageID = reader("PageID").ToString
                 Me.PageTitle = reader("PageTitle").ToString
                 Me.PageTitleNone = reader("PageTitleNone").ToString
-                Me.Status = Boolean.Parse(reader("Status").ToString)
+                Me.Status = util.ConvertIntToBool(Integer.Parse(reader("Status").ToString))
                 Me.CommentsEnabled = Boolean.Parse(reader("CommentsEnabled").ToString)
                 Me.ViewCount = Integer.Parse(reader("ViewCount").ToString)
                 Me.CreatedDate = DateTime.Parse(reader("CreatedDate").ToString)

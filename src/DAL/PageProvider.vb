@@ -123,7 +123,7 @@ Public Class PageProvider
         Dim parameters(1) As SqlParameter
         parameters(0) = New SqlParameter("@PageID", SqlDbType.VarChar, 30)
         parameters(0).Value = p.PageID
-        Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "Melnovel_Pages_GetByEdit")
+        Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "Melnovel_Pages_GetByEdit", parameters)
     End Function
 
     ''' <summary>
