@@ -1,20 +1,31 @@
 Imports System.Data.SqlClient
+Imports System.Reflection
 
 ' FenlaRenDataContext (job 20) and Categories.WriteCat, on rows the site's BLL classes create.
 Public Class DataContextTests
     Private Shared ReadOnly Key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
     ' A year no other test uses, for the archive and the month counts.
-    Private Shared ReadOnly Year As Integer = 1100 + New Random().Next(800)
+    Private Shared ReadOnly Year As Integer = 1800 + New Random().Next(150)
     Private Shared ReadOnly UserName As String = "dc" & Key
     Private Shared UserID, ParentID, CatID, TagID, ArticleID As Integer
     Private Shared PageID As String
     Private Shared Made As Boolean
 
-    ' One author, a category under a parent, an approved article in it released on 30 June 23:30
-    ' with a tag and two comments, and a published page with a comment and a draft page.
     Public Sub New()
         NewRequest()
-        If Made Then Return
+        ' Under Mono, the first HttpContext switches ConfigurationManager to the web configuration
+        ' for good, which has no web.config here, so connectionStrings (the data context's
+        ' MelnovelDBConnectionString) vanish; this puts the tests' App.config back.
+        Dim cm As Type = GetType(System.Configuration.ConfigurationManager)
+        cm.GetMethod("ChangeConfigurationSystem", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing,
+            {Activator.CreateInstance(cm.Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True)})
+        If Not Made Then MakeRows()
+    End Sub
+
+    ' One author, a category under a parent, an approved article in it released on 30 June 23:30
+    ' with a tag and two comments, and a published page with a comment and a draft page.
+    Private Shared Sub MakeRows()
+        Made = True
         Using c As New SqlConnection(Configs.ConnectionString), cmd As New SqlCommand("INSERT INTO Melnovel_tblUser (UserName, Email, SiteID) VALUES (@n, 'dc@example.com', 1)", c)
             cmd.Parameters.AddWithValue("@n", UserName)
             c.Open()
@@ -49,7 +60,6 @@ Public Class DataContextTests
         Using db As New FenlaRenDataContext
             TagID = db.Tags.Single(Function(t) t.TagName = "dctag" & Key).TagID
         End Using
-        Made = True
     End Sub
 
     <Fact>
