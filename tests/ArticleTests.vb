@@ -146,7 +146,7 @@ Public Class ArticleTests
 
     <Fact>
     Public Sub WriteArchive_lists_the_months_newest_year_first()
-        Using db As New FenlaRenDataContext(Configs.ConnectionString) ' connectionStrings are not read under a request
+        Using db As New FenlaRenDataContext()
             db.Melnovel_PostCount_Update("07-1901", 1) : db.Melnovel_PostCount_Update("07-1901", 1)
             db.Melnovel_PostCount_Update("02-1902", 1)
         End Using

@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.Reflection
 
 ' FenlaRenDataContext (job 20) and Categories.WriteCat, on rows the site's BLL classes create.
 Public Class DataContextTests
@@ -13,12 +12,6 @@ Public Class DataContextTests
 
     Public Sub New()
         NewRequest()
-        ' Under Mono, the first HttpContext switches ConfigurationManager to the web configuration
-        ' for good, which has no web.config here, so connectionStrings (the data context's
-        ' MelnovelDBConnectionString) vanish; this puts the tests' App.config back.
-        Dim cm As Type = GetType(System.Configuration.ConfigurationManager)
-        cm.GetMethod("ChangeConfigurationSystem", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing,
-            {Activator.CreateInstance(cm.Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True)})
         If Not Made Then MakeRows()
     End Sub
 

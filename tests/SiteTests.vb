@@ -34,7 +34,7 @@ Public Class SiteTests
         NewRequest()
         Dim cat As New Categories With {.Title = "Site menu cat", .TitleNone = "site-menu-cat", .Description = "", .CatIndex = 1, .SubCat = 0}
         cat.Create()
-        Dim a As New Articles With {.Title = "Site front story", .Abstract = "Front", .Approved = True, .CommentEnabled = True, .ReleaseDate = Date.Now.AddDays(-1), .ExpireDate = Date.Now.AddYears(1), .CreatedDate = Date.Now, .ImagePath = "", .TitleNone = "site-front-story", .ArticlePassword = "", .PostVisible = "1", .ArticlePath = "/site-front-story", .IsTopPage = True}
+        Dim a As New Articles With {.Title = "Site front story", .Abstract = "Front", .Approved = True, .CommentEnabled = True, .ReleaseDate = New Date(2099, 12, 31), .ExpireDate = New Date(2100, 1, 1), .CreatedDate = Date.Now, .ImagePath = "", .TitleNone = "site-front-story", .ArticlePassword = "", .PostVisible = "1", .ArticlePath = "/site-front-story", .IsTopPage = True}
         a.Create()
         Dim body As String = Nothing
         Fetch(Site, New CookieContainer(), body)
