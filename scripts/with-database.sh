@@ -14,6 +14,7 @@ stop() {
   rm -rf "$run"
 }
 trap stop EXIT
+trap 'exit 130' INT TERM
 mariadb-install-db --user=root --datadir="$run/data" --auth-root-authentication-method=normal >"$run/install.log" 2>&1 || { cat "$run/install.log"; exit 1; }
 mariadbd --no-defaults --skip-name-resolve --user=root --datadir="$run/data" --socket="$sock" --bind-address=127.0.0.1 --port=3307 \
   --character-set-server=utf8mb4 --collation-server=utf8mb4_general_ci >"$run/mariadb.log" 2>&1 &
@@ -33,6 +34,3 @@ mono "$root/stubs/SqlServerStandIn/bin/Release/net48/SqlServerStandIn.exe" >"$ru
 standin=$!
 for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 1; done
 FENLAREN_DB_SOCKET="$sock" "$@"
-rc=$?
-[ "${FENLAREN_SHOW_LOGS:-}" ] && cat "$run/standin.log"
-exit $rc

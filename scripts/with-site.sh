@@ -26,13 +26,15 @@ http {
   }
 }
 CONF
+stop() {
+  nginx -c "$run/nginx.conf" -p "$run" -e "$run/logs/error.log" -s stop 2>/dev/null
+  [ -n "${fastcgi:-}" ] && kill "$fastcgi" 2>/dev/null && wait "$fastcgi" 2>/dev/null
+  rm -rf "$run"
+}
+trap stop EXIT
+trap 'exit 130' INT TERM
 (cd "$root/example" && exec fastcgi-mono-server4 --applications=/:. --socket=tcp:127.0.0.1:9000) >"$run/fastcgi.log" 2>&1 &
 fastcgi=$!
 nginx -c "$run/nginx.conf" -p "$run" -e "$run/logs/error.log"
 for _ in $(seq 60); do (exec 3<>/dev/tcp/127.0.0.1/8080) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.1/9000) 2>/dev/null && break; sleep 1; done
 "$@"
-rc=$?
-nginx -c "$run/nginx.conf" -p "$run" -e "$run/logs/error.log" -s stop 2>/dev/null
-kill "$fastcgi" 2>/dev/null; wait "$fastcgi" 2>/dev/null
-rm -rf "$run"
-exit $rc

@@ -47,4 +47,16 @@ Public Class BodyFileTests
         Assert.Equal("4,5", r.ArrayCatID)
         Assert.True(r.Approved)
     End Sub
+
+    <Fact>
+    Public Sub Article_body_is_found_by_GetByEdit_from_its_created_date()
+        NewRequest()
+        Dim a As Articles = NewArticle("Body edit " & Uid())
+        a.WriteXmlbyId(a.ArticlesId, a.CreatedDate.Day, a.CreatedDate.Month, a.CreatedDate.Year, "Edited body", 0, "")
+
+        Dim r As New Articles With {.ArticlesId = a.ArticlesId}
+        r.GetByEdit()
+        Assert.Equal(a.Title, r.Title)
+        Assert.Equal("Edited body", r.Body)
+    End Sub
 End Class
