@@ -63,10 +63,8 @@ END //
 -- ReturnValue 1 when the account with this ID and e-mail got the new password, else 0.
 CREATE PROCEDURE tbl_Admin_ResetPassword(IN NewPassword VARCHAR(450), IN UserID INT, IN Email VARCHAR(50))
 BEGIN
-  DECLARE n INT;
   UPDATE tbl_Admin a SET a.Password = NewPassword WHERE a.UserID = UserID AND a.Email = Email;
-  SET n = ROW_COUNT();
-  SELECT n AS ReturnValue;
+  SELECT ROW_COUNT() AS ReturnValue;
 END //
 
 CREATE PROCEDURE tbl_Admin_CheckEmail(IN Email VARCHAR(50))
