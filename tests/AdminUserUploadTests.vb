@@ -28,12 +28,13 @@ Public Class AdminUserUploadTests
 
     <Fact>
     Public Sub Admin_account_is_created_found_updated_given_a_new_password_and_deleted()
-        Dim name As String = "adm" & Tag
-        Dim a As New AdminClass With {.UserName = name, .Password = "secret1", .Email = name & "@a.vn", .Permission = 2, .Status = 1}
+        ' A name longer than 50 characters and an e-mail longer than 30 reach every lookup whole.
+        Dim name As String = "adm" & Tag & New String("n"c, 50), mail As String = "adm" & Tag & New String("e"c, 25) & "@a.vn"
+        Dim a As New AdminClass With {.UserName = name, .Password = "secret1", .Email = mail, .Permission = 2, .Status = 1}
         a.Create()
         Dim l As New AdminClass With {.UserName = name, .Password = "secret1"}
         Assert.True(l.Login())
-        Assert.Equal({name & "@a.vn", "2", "1"}, {l.Email, l.Permission.ToString(), l.Status.ToString()})
+        Assert.Equal({mail, "2", "1"}, {l.Email, l.Permission.ToString(), l.Status.ToString()})
         Assert.True(a.CheckExitsAdmin())
         Assert.True(a.CheckEmailAvaiable())
         Dim g As New AdminClass With {.UserID = l.UserID}
@@ -42,7 +43,7 @@ Public Class AdminUserUploadTests
         Dim all As DataSet = New AdminClass With {.Status = 1, .Permission = 2}.GetAll()
         Assert.Contains(all.Tables(0).Rows.Cast(Of DataRow)(), Function(r) CInt(r("UserID")) = l.UserID AndAlso r("UserName").ToString() = name)
 
-        g.Email = "new" & Tag & "@a.vn"
+        g.Email = "new" & Tag & New String("e"c, 25) & "@a.vn"
         g.Permission = 3
         g.Update()
         Dim g2 As New AdminClass With {.UserID = l.UserID}

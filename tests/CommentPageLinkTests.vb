@@ -91,12 +91,16 @@ Public Class CommentPageLinkTests
         Dim ip As String = "10." & rnd.Next(256) & "." & rnd.Next(256) & "." & rnd.Next(256)
         Dim articleId As Integer = NewArticle("/a/cplrules.aspx")
         Dim c As Comments = NewComment(articleId, Nothing, Unique("cplrule"), "javascript:alert(1)", ip)
-        ' An address goes into IPBlock.jt once; blocking it again answers False.
+        ' An address goes into IPBlock.jt once, also after a listed address that ends with it;
+        ' blocking it again answers False.
+        Dim longer As Comments = NewComment(articleId, Nothing, Unique("cplrule"), , "1" & ip)
+        Assert.Equal("1" & ip & "|True", New Comments With {.CommentsID = longer.CommentsID}.BlockIP())
         Dim blocker As New Comments With {.CommentsID = c.CommentsID}
         Assert.Equal(ip & "|True", blocker.BlockIP())
         Assert.Equal(ip & "|False", blocker.BlockIP())
         Dim blocked As String = File.ReadAllText(Configs.FolderSaveData & "IPBlock.jt")
-        Assert.Equal(blocked.IndexOf(ip & "|"), blocked.LastIndexOf(ip & "|"))
+        Assert.Contains("1" & ip & "|", blocked)
+        Assert.Equal(("|" & blocked).IndexOf("|" & ip & "|"), ("|" & blocked).LastIndexOf("|" & ip & "|"))
         ' A commenter URL that is not http or https gives no link.
         Dim w As New Comments With {.ArticleId = articleId}
         w.WriteAricleComment(0)
@@ -106,7 +110,7 @@ Public Class CommentPageLinkTests
         ' An empty keyword finds every comment.
         Assert.Equal(1, New Comments().Find().Tables(0).Select("CommentsID = " & c.CommentsID).Length)
         ' With no comments left, the article's comment file is deleted.
-        c.Delete()
+        c.Delete() : longer.Delete()
         w.WriteAricleComment(0, articleId.ToString)
         Assert.False(File.Exists(CommentFile(articleId.ToString)))
     End Sub

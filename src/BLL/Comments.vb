@@ -65,7 +65,7 @@ Public Class Comments
             rf.Close()
 
             reStr = str_blockip
-            If str.Contains(str_blockip) = False Then
+            If ("|" & str).Contains("|" & str_blockip) = False Then
                 rInfo = str & str_blockip
                 Using writer As StreamWriter = New StreamWriter(Configs.FolderSaveData & "IPBlock.jt", False, System.Text.Encoding.UTF8)
                     writer.Write(rInfo)

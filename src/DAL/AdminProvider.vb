@@ -91,7 +91,7 @@ Public Class AdminProvider
     ''' <param name="objAdmin">an object</param>
     Public Function Login(ByVal objAdmin As BLL.AdminClass) As SqlDataReader
         Dim arrParams(2) As SqlParameter
-        arrParams(0) = New SqlParameter("@UserName", SqlDbType.NVarChar, 50)
+        arrParams(0) = New SqlParameter("@UserName", SqlDbType.NVarChar, 100)
         arrParams(0).Value = util.NoHTML(objAdmin.UserName)
 
         arrParams(1) = New SqlParameter("@Password", SqlDbType.VarChar, 150)
@@ -125,7 +125,7 @@ Public Class AdminProvider
         arrParams(1) = New SqlParameter("@UserID", SqlDbType.VarChar, 150)
         arrParams(1).Value = objAdmin.UserID
 
-        arrParams(2) = New SqlParameter("@Email", SqlDbType.VarChar, 30)
+        arrParams(2) = New SqlParameter("@Email", SqlDbType.VarChar, 50)
         arrParams(2).Value = util.NoHTML(objAdmin.Email)
 
         Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "tbl_Admin_ResetPassword", arrParams)
@@ -137,7 +137,7 @@ Public Class AdminProvider
     ''' </summary>
     Public Function CheckEmailAvaiable(ByVal objUser As BLL.AdminClass) As SqlDataReader
         Dim arrParams(1) As SqlParameter
-        arrParams(0) = New SqlParameter("@Email", SqlDbType.VarChar, 30)
+        arrParams(0) = New SqlParameter("@Email", SqlDbType.VarChar, 50)
         arrParams(0).Value = objUser.Email
         Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "tbl_Admin_CheckEmail", arrParams)
     End Function
@@ -147,7 +147,7 @@ Public Class AdminProvider
     ''' </summary>
     Public Function GetUserByEmail(ByVal objUser As BLL.AdminClass) As SqlDataReader
         Dim arrParams(1) As SqlParameter
-        arrParams(0) = New SqlParameter("@Email", SqlDbType.VarChar, 30)
+        arrParams(0) = New SqlParameter("@Email", SqlDbType.VarChar, 50)
         arrParams(0).Value = objUser.Email
         Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "tbl_Admin_GetUserByEmail", arrParams)
     End Function
@@ -157,7 +157,7 @@ Public Class AdminProvider
     ''' </summary>
     Public Function CheckExitsAdmin(ByVal objUser As BLL.AdminClass) As SqlDataReader
         Dim arrParams(1) As SqlParameter
-        arrParams(0) = New SqlParameter("@UserName", SqlDbType.VarChar, 30)
+        arrParams(0) = New SqlParameter("@UserName", SqlDbType.VarChar, 100)
         arrParams(0).Value = objUser.UserName
         Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "tbl_Admin_Exits", arrParams)
     End Function

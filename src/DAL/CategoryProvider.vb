@@ -36,7 +36,7 @@ Namespace DAL
 
     Public Sub Update(ByVal Cat As Categories)
         Dim Prams(6) As SqlParameter
-        Prams(0) = New SqlParameter("@Title", SqlDbType.NVarChar, 50)
+        Prams(0) = New SqlParameter("@Title", SqlDbType.NVarChar, 250)
         Prams(0).Value = Cat.Title
         Prams(1) = New SqlParameter("@Description", SqlDbType.NVarChar, 350)
         Prams(1).Value = Cat.Description
