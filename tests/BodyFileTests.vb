@@ -35,7 +35,7 @@ Public Class BodyFileTests
     <Fact>
     Public Sub Article_body_is_written_under_year_month_day_and_read_back()
         NewRequest()
-        Dim a As New Articles With {.ArticlesId = 7, .Title = "Body file", .ViewCount = 2, .ReleaseDate = New Date(2026, 12, 15), .PostVisible = "1", .ArticlePath = "/p/7", .ArticlePassword = "", .ImagePath = "", .Approved = True}
+        Dim a As New Articles With {.ArticlesId = 7, .Title = "Body file", .ViewCount = 2, .ReleaseDate = New Date(2026, 12, 15), .PostVisible = "1", .ArticlePath = "/p/7", .ArticlePassword = "", .ImagePath = "", .Approved = True, .TotalComment = 2, .TotalRating = 5}
         a.WriteXmlbyId(7, 15, 12, 2026, "Hello body", 4, "4,5")
         Assert.True(File.Exists(Configs.ArticleFile & "ListFile/2026/12/15/7.xml"))
 
@@ -45,6 +45,7 @@ Public Class BodyFileTests
         Assert.Equal("Hello body", r.Body)
         Assert.Equal(4, r.CategoryId)
         Assert.Equal("4,5", r.ArrayCatID)
+        Assert.Equal(2, r.TotalComment)
         Assert.True(r.Approved)
     End Sub
 

@@ -41,6 +41,12 @@ Public Class CategoryTagTests
         Dim parents = top.WriteCategoryInside(2)
         Assert.Contains("<option value=""" & top.CatID & """>Top " & key, parents)
         Assert.DoesNotContain("Sub " & key, parents) ' type 2 offers top-level categories only
+        ' Quotes and ampersands in a title are written as text, in the lists and in the breadcrumb.
+        top.Title = "Top """ & key & """ & co" : top.Update()
+        Dim shown = "Top &quot;" & key & "&quot; &amp; co"
+        Assert.Contains("title=""" & shown & """>" & shown & "</a>", top.WriteCategoryInside(1))
+        Assert.Contains("<option value=""" & top.CatID & """>" & shown & "</option>", top.WriteCategoryInside(2))
+        Assert.Contains(""">" & shown & "</a></li><li>Sub " & key & "</li>", child.WriteCat(child.CatID, top.CatID, "Home"))
     End Sub
 
     <Fact>

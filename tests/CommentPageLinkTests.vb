@@ -133,8 +133,9 @@ Public Class CommentPageLinkTests
         after.GetAfterIns()
         Assert.Equal(Tuple.Create(title & " edited", True, False, 1, p.PagePath, "pw"), Tuple.Create(after.PageTitle, after.Status, after.CommentsEnabled, after.ViewCount, after.PagePath, after.PagePassword))
 
+        p.PageTitle &= " & ""co""" : p.Update()
         p.WriteTop10Last()
-        Assert.Contains("<li><a href=""" & p.PagePath & """ title=""" & p.PageTitle & """>", p.ReadTop10Last())
+        Assert.Contains("<li><a href=""" & p.PagePath & """ title=""" & title & " edited &amp; &quot;co&quot;"">", p.ReadTop10Last())
         Assert.Equal(1, p.GetAll().Tables(0).Select("PageID = '" & p.PageID & "'").Length)
         p.Delete()
         Assert.Equal(0, p.GetAll().Tables(0).Select("PageID = '" & p.PageID & "'").Length)
@@ -170,6 +171,10 @@ Public Class CommentPageLinkTests
         Assert.Equal("<li><a href=""http://" & name & "False.example/"" title=""" & name & "False"" target=""_top"">" & name & "False</a></li>", byCat)
         Assert.Equal("OK", cat.WriteLinkCat(5))
         Assert.Contains("<h3>" & cat.CatName & "</h3><div class=""hr fl"">&nbsp;</div><div class=""content-box""><ul>" & byCat & "</ul>", link.ReadTopLink())
+        ' A name is shown as text, and an address that is not http or https gives an empty href.
+        Dim marked As New Link With {.LinkName = "<b>" & name, .LinkAddress = "javascript:alert(1)", .LinkDesc = "d", .TargetType = 2, .LinkCat = cat.CatID}
+        marked.Create() : marked.SetTempLinkCat(0)
+        Assert.Contains("<li><a href="""" title=""&lt;b&gt;" & name & """>&lt;b&gt;" & name & "</a></li>", lister.GetByCat(0, cat.CatID))
 
         link.LinkName = name & "Renamed"
         link.Update()
@@ -204,6 +209,9 @@ Public Class CommentPageLinkTests
         ' An empty category gets no box in the sidebar file.
         cat.WriteLinkCat(5)
         Assert.DoesNotContain(cat.CatName, New Link().ReadTopLink())
+        ' A name with markup is written as text.
+        cat.CatName = "<i>" & cat.CatName : cat.Update()
+        Assert.Contains("<option value=""" & cat.CatID & """>&lt;i&gt;" & cat.CatName.Substring(3) & "</option>", cat.WriteLinkCat(4))
         cat.Delete()
         Assert.Equal(0, cat.GetByName().Tables(0).Rows.Count)
     End Sub

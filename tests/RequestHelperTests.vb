@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Web
 
 Public Class RequestHelperTests
@@ -21,10 +22,26 @@ Public Class RequestHelperTests
         util.ValidateLogin("/mt-inside/Articles.aspx")
         Assert.Equal("/mt-inside/Login.aspx?msg=Denied&ReURL=/mt-inside/Articles.aspx", ctx.Response.RedirectLocation)
 
+        ' A UserName cookie alone signs nobody in; the session does (see SiteTests).
         ctx = NewRequest()
         ctx.Request.Cookies.Add(New HttpCookie("UserName", "lan"))
         util.ValidateLogin("")
-        Assert.Null(ctx.Response.RedirectLocation)
+        Assert.Equal("/mt-inside/Login.aspx?msg=Denied&ReURL=", ctx.Response.RedirectLocation)
+    End Sub
+
+    ' An upload as the site's request gives it; HttpPostedFile has no public constructor.
+    Private Shared Function Posted(ByVal bytes As Byte()) As HttpPostedFile
+        Return CType(Activator.CreateInstance(GetType(HttpPostedFile), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing,
+            New Object() {"f.gif", "image/gif", New MemoryStream(bytes), 0L, CLng(bytes.Length)}, Nothing), HttpPostedFile)
+    End Function
+
+    <Fact>
+    Public Sub IsImage_takes_a_non_empty_image_only()
+        Dim gif As HttpPostedFile = Posted(Convert.FromBase64String("R0lGODlhAQABAIAAAAAAAP///yH5BAEAAAAALAAAAAABAAEAAAIBRAA7"))
+        Assert.True(util.IsImage(gif))
+        Assert.Equal(0L, gif.InputStream.Position)
+        Assert.False(util.IsImage(Posted(Text.Encoding.ASCII.GetBytes("MZ not an image"))))
+        Assert.False(util.IsImage(Posted(New Byte() {})))
     End Sub
 
     <Fact>

@@ -58,6 +58,8 @@ Public Class TextUtilitiesTests
         Assert.Equal("Việt Đ", util.QuoteToUnicode("Vi&#7879;t &#272;"))
         Assert.Equal("""a"" & <b> Đă", util.QuoteToUnicode("&quot;a&quot; &amp; &lt;b&gt; &#208;&#462;"))
         Assert.Equal("one two ", util.QuoteToUnicode("one two three", 8))
+        ' A reference above 65535, and the two halves that UnicodeToQuote gives for it.
+        Assert.Equal("😀😀", util.QuoteToUnicode("&#128512;" & util.UnicodeToQuote("😀")))
     End Sub
 
     <Fact>

@@ -118,12 +118,13 @@ Namespace BLL
             End Set
         End Property
 
+        Private _totalComment As Integer
         Public Property TotalComment() As Integer
             Get
-                Return _totalRating
+                Return _totalComment
             End Get
             Set(ByVal value As Integer)
-                _totalRating = value
+                _totalComment = value
             End Set
         End Property
 

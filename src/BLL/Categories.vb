@@ -116,18 +116,18 @@ Public Class Categories
                     strDel = ""
                     str.Append("<td align=""center""></td>")
                 End If
-                str.Append("<td onmouseover=""javascript:Util.DisplayAction(" & i.ToString & ");"" onmouseout=""javascript:Util.HideAction(" & i.ToString & ");""><a class=""lnkArticle"" href=""ArticleCategory.aspx?action=Edit&CatID=" & dr("CatID").ToString & """ title=""" & dr("Title").ToString & """>" & dr("Title").ToString & "</a><div style=""display:none;"" class=""row-actions"" id=""row-actions-" & i.ToString() & """><span class=""edit""><a href=""ArticleCategory.aspx?action=Edit&CatID=" & dr("CatID").ToString & """>Edit</a> | </span>" & strDel & "</div></td>")
-                str.Append("<td>" & dr("Description").ToString & "</td>")
+                str.Append("<td onmouseover=""javascript:Util.DisplayAction(" & i.ToString & ");"" onmouseout=""javascript:Util.HideAction(" & i.ToString & ");""><a class=""lnkArticle"" href=""ArticleCategory.aspx?action=Edit&CatID=" & dr("CatID").ToString & """ title=""" & HttpUtility.HtmlEncode(dr("Title").ToString) & """>" & HttpUtility.HtmlEncode(dr("Title").ToString) & "</a><div style=""display:none;"" class=""row-actions"" id=""row-actions-" & i.ToString() & """><span class=""edit""><a href=""ArticleCategory.aspx?action=Edit&CatID=" & dr("CatID").ToString & """>Edit</a> | </span>" & strDel & "</div></td>")
+                str.Append("<td>" & HttpUtility.HtmlEncode(dr("Description").ToString) & "</td>")
                 str.Append("<td align=""center"">" & dr("TotalArticles").ToString & "</td>")
                 str.Append("</tr>")
             ElseIf type = 2 Or type = 4 Or type = 5 Then
                 If selectedID = dr("CatID").ToString Then
-                    str.Append("<option selected=""selected"" value=""" & dr("CatID").ToString & """>" & dr("Title").ToString & "</option>")
+                    str.Append("<option selected=""selected"" value=""" & dr("CatID").ToString & """>" & HttpUtility.HtmlEncode(dr("Title").ToString) & "</option>")
                 Else
-                    str.Append("<option value=""" & dr("CatID").ToString & """>" & dr("Title").ToString & "</option>")
+                    str.Append("<option value=""" & dr("CatID").ToString & """>" & HttpUtility.HtmlEncode(dr("Title").ToString) & "</option>")
                 End If
             ElseIf type = 3 Then
-                str.Append("<span class=""cboCatItem""><label><input type=""checkbox"" id=""cboCategory" & dr("CatID").ToString & """ name=""cboCategory"" value=""" & dr("CatID").ToString & "|" & dr("SubCat").ToString & """ />" & dr("Title").ToString & "</label></span>")
+                str.Append("<span class=""cboCatItem""><label><input type=""checkbox"" id=""cboCategory" & dr("CatID").ToString & """ name=""cboCategory"" value=""" & dr("CatID").ToString & "|" & dr("SubCat").ToString & """ />" & HttpUtility.HtmlEncode(dr("Title").ToString) & "</label></span>")
             End If
             i += 1
             drCate = CategoryPrv.GetParentCat(Int32.Parse(dr("CatID").ToString))
@@ -146,17 +146,17 @@ Public Class Categories
                         strDel = ""
                         str.Append("<td align=""center""></td>")
                     End If
-                    str.Append("<td onmouseover=""javascript:Util.DisplayAction(" & i.ToString & ");"" onmouseout=""javascript:Util.HideAction(" & i.ToString & ");""><a class=""lnkArticle"" href=""ArticleCategory.aspx?action=Edit&CatID=" & drCate("CatID").ToString & """ title=""" & drCate("Title").ToString & """>+---&nbsp;" & drCate("Title").ToString & "</a><div style=""display:none;"" class=""row-actions"" id=""row-actions-" & i.ToString() & """><span class=""edit""><a href=""ArticleCategory.aspx?action=Edit&CatID=" & drCate("CatID").ToString & """>Edit</a> | </span>" & strDel & "</div></td>")
-                    str.Append("<td>" & drCate("Description").ToString & "</td>")
+                    str.Append("<td onmouseover=""javascript:Util.DisplayAction(" & i.ToString & ");"" onmouseout=""javascript:Util.HideAction(" & i.ToString & ");""><a class=""lnkArticle"" href=""ArticleCategory.aspx?action=Edit&CatID=" & drCate("CatID").ToString & """ title=""" & HttpUtility.HtmlEncode(drCate("Title").ToString) & """>+---&nbsp;" & HttpUtility.HtmlEncode(drCate("Title").ToString) & "</a><div style=""display:none;"" class=""row-actions"" id=""row-actions-" & i.ToString() & """><span class=""edit""><a href=""ArticleCategory.aspx?action=Edit&CatID=" & drCate("CatID").ToString & """>Edit</a> | </span>" & strDel & "</div></td>")
+                    str.Append("<td>" & HttpUtility.HtmlEncode(drCate("Description").ToString) & "</td>")
                     str.Append("<td align=""center"">" & drCate("TotalArticles").ToString & "</td>")
                     str.Append("</tr>")
                 ElseIf type = 3 Then
-                    str.Append("<span class=""cboCatItem"">&nbsp;&nbsp;&nbsp;&nbsp;<label><input type=""checkbox"" name=""cboCategory"" id=""cboCategory" & drCate("CatID").ToString & """ value=""" & drCate("CatID").ToString & "|" & drCate("SubCat").ToString & """ />" & drCate("Title").ToString & "</label></span>")
+                    str.Append("<span class=""cboCatItem"">&nbsp;&nbsp;&nbsp;&nbsp;<label><input type=""checkbox"" name=""cboCategory"" id=""cboCategory" & drCate("CatID").ToString & """ value=""" & drCate("CatID").ToString & "|" & drCate("SubCat").ToString & """ />" & HttpUtility.HtmlEncode(drCate("Title").ToString) & "</label></span>")
                 ElseIf type = 4 Or type = 5 Then
                     If selectedID = drCate("CatID").ToString Then
-                        str.Append("<option selected=""selected"" value=""" & drCate("CatID").ToString & """>----" & drCate("Title").ToString & "</option>")
+                        str.Append("<option selected=""selected"" value=""" & drCate("CatID").ToString & """>----" & HttpUtility.HtmlEncode(drCate("Title").ToString) & "</option>")
                     Else
-                        str.Append("<option value=""" & drCate("CatID").ToString & """>----" & drCate("Title").ToString & "</option>")
+                        str.Append("<option value=""" & drCate("CatID").ToString & """>----" & HttpUtility.HtmlEncode(drCate("Title").ToString) & "</option>")
                     End If
                 End If
                 i += 1
@@ -227,12 +227,12 @@ Public Class Categories
                 Dim query = From c In db.ArticleCategories Where (c.CatID = _CatID Or (c.CatID = _SubCat And c.SiteID = CDbl(Configs.SiteID))) Order By c.SubCat Select c.CatID, c.Title, c.TitleNone, c.SubCat
                 For Each t In query
                     If _CatID = t.CatID Then
-                        str.Append("<li>" & t.Title & "</li>")
+                        str.Append("<li>" & HttpUtility.HtmlEncode(t.Title) & "</li>")
                         Me.Title = t.Title
                         Me.SubCat = _SubCat
                         Me.CatID = _CatID
                     Else
-                        str.Append("<li><a href=""/c" & t.CatID & "s" & t.SubCat & "/" & t.TitleNone & """>" & t.Title & "</a></li>")
+                        str.Append("<li><a href=""/c" & t.CatID & "s" & t.SubCat & "/" & t.TitleNone & """>" & HttpUtility.HtmlEncode(t.Title) & "</a></li>")
                     End If
                 Next
             End Using

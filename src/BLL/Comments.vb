@@ -110,7 +110,7 @@ Public Class Comments
     Public Function Find() As DataSet
         Return commentPrv.Find(Me)
     End Function
-    Private Function CommenterLink(ByVal url As String) As String
+    Friend Shared Function CommenterLink(ByVal url As String) As String
         Dim target As Uri = Nothing
         If String.IsNullOrEmpty(url) OrElse Not Uri.TryCreate(url, UriKind.Absolute, target) Then Return ""
         If target.Scheme <> Uri.UriSchemeHttp AndAlso target.Scheme <> Uri.UriSchemeHttps Then Return ""

@@ -115,7 +115,7 @@ Public Class Link
             If reader.HasRows = True Then
                 While reader.Read
                     If t = 0 Then
-                        result.Append("<a href=""/LinkManager.aspx?action=getByCat&CatID=").Append(reader("CatID").ToString).Append(""">").Append(reader("CatName").ToString).Append("</a>,")
+                        result.Append("<a href=""/LinkManager.aspx?action=getByCat&CatID=").Append(reader("CatID").ToString).Append(""">").Append(HttpUtility.HtmlEncode(reader("CatName").ToString)).Append("</a>,")
                     ElseIf t = 1 Then
                         result.Append(reader("CatID").ToString).Append(",")
                     End If
@@ -157,7 +157,7 @@ Public Class Link
                         Case Else
                             strTarget = " target=""_blank"""
                     End Select
-                    If row("IsPrivate").ToString = "False" Then result.Append("<li><a href=""" & row("LinkAddress").ToString & """ title=""" & row("LinkName").ToString & """" & strTarget & ">" & row("LinkName").ToString & "</a></li>")
+                    If row("IsPrivate").ToString = "False" Then result.Append("<li><a href=""" & Comments.CommenterLink(row("LinkAddress").ToString) & """ title=""" & HttpUtility.HtmlEncode(row("LinkName").ToString) & """" & strTarget & ">" & HttpUtility.HtmlEncode(row("LinkName").ToString) & "</a></li>")
                 Next
             End If
         Catch ex As Exception

@@ -107,12 +107,12 @@ Public Class LinkCat
             tb = Me.GetAll.Tables(0)
             For Each row As DataRow In tb.Rows
                 If type = 0 Or type = 3 Then
-                    stb.Append("<span class=""cboCatItem""><label><input type=""checkbox"" style=""width:1%;"" id=""cboCategory" & row("CatID").ToString & """ name=""cboCategory"" value=""" & row("CatID").ToString & """ />" & row("CatName").ToString & "</label></span>")
+                    stb.Append("<span class=""cboCatItem""><label><input type=""checkbox"" style=""width:1%;"" id=""cboCategory" & row("CatID").ToString & """ name=""cboCategory"" value=""" & row("CatID").ToString & """ />" & HttpUtility.HtmlEncode(row("CatName").ToString) & "</label></span>")
                 ElseIf type = 4 Then
-                    stb.Append("<option value=""" & row("CatID").ToString & """>" & row("CatName").ToString & "</option>")
+                    stb.Append("<option value=""" & row("CatID").ToString & """>" & HttpUtility.HtmlEncode(row("CatName").ToString) & "</option>")
                 ElseIf type = 5 Then
                     If Integer.Parse(row("TotalLink").ToString) > 0 Then
-                        stb.Append("<div class=""otherBox fl""><h3>" & row("CatName").ToString & "</h3><div class=""hr fl"">&nbsp;</div><div class=""content-box""><ul>")
+                        stb.Append("<div class=""otherBox fl""><h3>" & HttpUtility.HtmlEncode(row("CatName").ToString) & "</h3><div class=""hr fl"">&nbsp;</div><div class=""content-box""><ul>")
                         stb.Append(lnk.GetByCat(0, Integer.Parse(row("CatID").ToString)))
                         stb.Append("</ul></div></div>")
                     End If

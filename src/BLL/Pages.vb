@@ -218,21 +218,21 @@ Public Class Pages
 #Region "Page - GetAfterIns - String"
     Public Sub GetAfterIns()
         Try
-            Dim reader As SqlDataReader = PagePrv.GetAfterIns(Me)
-            If reader.Read Then
-                Me.PageID = reader("PageID").ToString
-                Me.PageTitle = reader("PageTitle").ToString
-                Me.PageTitleNone = reader("PageTitleNone").ToString
-                Me.Status = util.ConvertIntToBool(Integer.Parse(reader("Status").ToString))
-                Me.CommentsEnabled = Boolean.Parse(reader("CommentsEnabled").ToString)
-                Me.ViewCount = Integer.Parse(reader("ViewCount").ToString)
-                Me.CreatedDate = DateTime.Parse(reader("CreatedDate").ToString)
-                Me.ReleaseDate = DateTime.Parse(reader("ReleaseDate").ToString)
-                Me.PagePath = reader("PagePath").ToString
-                Me.PostVisible = Integer.Parse(reader("PostVisible").ToString)
-                Me.PagePassword = reader("PagePassword").ToString
-            End If
-            reader.Close()
+            Using reader As SqlDataReader = PagePrv.GetAfterIns(Me)
+                If reader.Read Then
+                    Me.PageID = reader("PageID").ToString
+                    Me.PageTitle = reader("PageTitle").ToString
+                    Me.PageTitleNone = reader("PageTitleNone").ToString
+                    Me.Status = util.ConvertIntToBool(Integer.Parse(reader("Status").ToString))
+                    Me.CommentsEnabled = Boolean.Parse(reader("CommentsEnabled").ToString)
+                    Me.ViewCount = Integer.Parse(reader("ViewCount").ToString)
+                    Me.CreatedDate = DateTime.Parse(reader("CreatedDate").ToString)
+                    Me.ReleaseDate = DateTime.Parse(reader("ReleaseDate").ToString)
+                    Me.PagePath = reader("PagePath").ToString
+                    Me.PostVisible = Integer.Parse(reader("PostVisible").ToString)
+                    Me.PagePassword = reader("PagePassword").ToString
+                End If
+            End Using
         Catch ex As Exception
         End Try
     End Sub
@@ -244,7 +244,7 @@ Public Class Pages
             stb.Append("<div class=""otherBox fl""><h3>Pages</h3><div class=""hr fl"">&nbsp;</div><div class=""content-box""><ul>")
             Dim reader As SqlDataReader = PagePrv.GetTop10Last
             While reader.Read
-                stb.Append("<li><a href=""" & reader("PagePath").ToString & """ title=""" & reader("PageTitle").ToString & """>" & reader("PageTitle").ToString & "</a></li>")
+                stb.Append("<li><a href=""" & HttpUtility.HtmlEncode(reader("PagePath").ToString) & """ title=""" & HttpUtility.HtmlEncode(reader("PageTitle").ToString) & """>" & HttpUtility.HtmlEncode(reader("PageTitle").ToString) & "</a></li>")
             End While
             reader.Close()
             stb.Append("</ul></div></div>")

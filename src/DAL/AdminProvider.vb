@@ -157,7 +157,7 @@ Public Class AdminProvider
     ''' </summary>
     Public Function CheckExitsAdmin(ByVal objUser As BLL.AdminClass) As SqlDataReader
         Dim arrParams(1) As SqlParameter
-        arrParams(0) = New SqlParameter("@UserName", SqlDbType.VarChar, 100)
+        arrParams(0) = New SqlParameter("@UserName", SqlDbType.NVarChar, 100)
         arrParams(0).Value = objUser.UserName
         Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "tbl_Admin_Exits", arrParams)
     End Function

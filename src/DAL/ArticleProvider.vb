@@ -14,12 +14,12 @@ Namespace DAL
         Public Function Create(ByVal a As Articles) As SqlDataReader
             Dim prams(17) As SqlParameter
             ' A string longer than its parameter Size is cut to that Size when sent. Here Title
-            ' keeps at most 550 characters and Abstract at most 1000.
+            ' keeps at most 550 characters and Abstract at most 3000.
             prams(0) = New SqlParameter("@Title", SqlDbType.NVarChar, 550)
             prams(0).Value = a.Title
             prams(1) = New SqlParameter("@IsPicture", SqlDbType.Int, 4)
             prams(1).Value = a.IsPicture
-            prams(2) = New SqlParameter("@Abstract", SqlDbType.NVarChar, 1000)
+            prams(2) = New SqlParameter("@Abstract", SqlDbType.NVarChar, 3000)
             prams(2).Value = a.Abstract
             prams(3) = New SqlParameter("@Approved", SqlDbType.Int, 4)
             prams(3).Value = a.Approved
@@ -90,8 +90,6 @@ Namespace DAL
             prams(0).Value = a.Title
             prams(1) = New SqlParameter("@IsPicture", SqlDbType.Int, 4)
             prams(1).Value = a.IsPicture
-            ' Abstract is sized 3000 here against 1000 in Create, so the cut-off point for long
-            ' text differs between the two calls.
             prams(2) = New SqlParameter("@Abstract", SqlDbType.NVarChar, 3000)
             prams(2).Value = a.Abstract
             prams(3) = New SqlParameter("@Approved", SqlDbType.Int, 4)

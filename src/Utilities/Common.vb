@@ -21,7 +21,7 @@ Public Class Common
             strReURL = "/mt-inside/Login.aspx?msg=Denied&ReURL=" + strUrl
         End If
 
-        If (GetCookie("UserName") = Nothing And GetSession("UserName") = Nothing) Then HttpContext.Current.Response.Redirect(strReURL, False)
+        If GetSession("UserName") = Nothing Then HttpContext.Current.Response.Redirect(strReURL, True)
     End Sub
 
     'Delete Files Function
@@ -43,7 +43,12 @@ Public Class Common
     Public Function IsImage(ByVal file As HttpPostedFile) As Boolean
         Dim result As Boolean
         If file.ContentLength > 0 Then
-            result = True
+            Try
+                System.Drawing.Image.FromStream(file.InputStream).Dispose()
+                result = True
+            Catch ex As Exception
+            End Try
+            file.InputStream.Position = 0
         End If
         Return result
     End Function
@@ -148,7 +153,7 @@ Public Class Common
             iOffset = timeOffset * -1
             timeZone = "-" & iOffset.ToString().PadLeft(2, "0"c)
         End If
-        Return dt.ToString("ddd, dd MMM yyyy HH:mm:ss " + timeZone.PadRight(5, "0"c))
+        Return dt.ToString("ddd, dd MMM yyyy HH:mm:ss " + timeZone.PadRight(5, "0"c), System.Globalization.CultureInfo.InvariantCulture)
     End Function
     Function utf8_to_ascii(ByVal strEncode As String) As String
         Dim strdecode, strchar As String
@@ -217,7 +222,7 @@ Public Class Common
                             Case "462"
                                 iStr = Left(iStr, m - 1) & "ă" & Mid(iStr, j + 1)
                             Case Else
-                                iStr = Left(iStr, m - 1) & ChrW(CLng(_String)) & Mid(iStr, j + 1)
+                                iStr = Left(iStr, m - 1) & If(CLng(_String) > 65535, Char.ConvertFromUtf32(CInt(_String)), ChrW(CLng(_String))) & Mid(iStr, j + 1)
                         End Select
                     End If
                 Else
@@ -353,8 +358,8 @@ Public Class Common
         strBody = Replace(strBody, ";;)", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/5.gif"" border=""0"" alt=""batting eyelashes"" width=""18"" height=""18"" />")
         strBody = Replace(strBody, ";))", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/71.gif"" border=""0"" />")
         strBody = Replace(strBody, ":O)", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/34.gif"" border=""0"" />")
-        strBody = Replace(strBody, ":D", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/4.gif"" border=""0"" alt=""big grin"" width=""18"" height=""18"" />")
         strBody = Replace(strBody, ">:D<", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/6.gif"" border=""0"" alt=""big hug"" width=""42"" height=""18"" />")
+        strBody = Replace(strBody, ":D", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/4.gif"" border=""0"" alt=""big grin"" width=""18"" height=""18"" />")
         strBody = Replace(strBody, ":-/", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/7.gif"" border=""0"" alt=""confused"" width=""18"" height=""18"" />")
         strBody = Replace(strBody, ":X", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/8.gif"" border=""0"" alt=""love struck"" width=""18"" height=""18"" />")
         strBody = Replace(strBody, ":>", "<img src=""" & VirtualFolder & "/Library/Editor/fckeditor/editor/images/smiley/yahoo/9.gif"" border=""0"" alt=""blushing"" width=""18"" height=""18"" />")
@@ -400,7 +405,7 @@ Public Class Common
     ' Date :  01/11/2009
     '*******************************************************************
     Public Function DateTimeToNum() As String
-        Return (Replace(Replace(Replace(String.Format("{0:yyyy/MM/dd HH:mm:ss}", Date.Now), " ", ""), "/", ""), ":", ""))
+        Return (Replace(Replace(Replace(String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:yyyy/MM/dd HH:mm:ss}", Date.Now), " ", ""), "/", ""), ":", ""))
     End Function
 
 End Class
