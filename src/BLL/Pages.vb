@@ -186,31 +186,31 @@ Public Class Pages
 #Region "Article - GetSingleEdit - String"
     Public Sub GetByEdit()
         Try
-            Dim reader As SqlDataReader = PagePrv.GetByEdit(Me)
-            If reader.Read Then
-                Me.PageID = reader("PageID").ToString
-                Me.PageTitle = reader("PageTitle").ToString
-                Me.PageTitleNone = reader("PageTitleNone").ToString
-                Me.Status = util.ConvertIntToBool(Integer.Parse(reader("Status").ToString))
-                Me.CommentsEnabled = Boolean.Parse(reader("CommentsEnabled").ToString)
-                Me.ViewCount = Integer.Parse(reader("ViewCount").ToString)
-                Me.CreatedDate = DateTime.Parse(reader("CreatedDate").ToString)
-                Me.ReleaseDate = DateTime.Parse(reader("ReleaseDate").ToString)
-                Me.PagePath = reader("PagePath").ToString
-                Me.PostVisible = Integer.Parse(reader("PostVisible").ToString)
-                Me.PagePassword = reader("PagePassword").ToString
-                Dim xmlPath As String = Configs.PageFile & "ListFile/" & Year(Me.CreatedDate).ToString & "/" & Month(Me.CreatedDate).ToString & "/" & Day(Me.CreatedDate).ToString & "/" & Me.PageID & ".xml"
-                If File.Exists(xmlPath) Then
-                    Dim doc As New XmlDocument
-                    doc.XmlResolver = Nothing
-                    doc.Load(xmlPath)
-                    Dim nodeList As XmlNodeList = doc.SelectNodes("Pages/Page")
-                    Dim node As XmlNode
-                    node = nodeList.Item(0).SelectSingleNode("Body")
-                    Me.Body = node.InnerText
+            Using reader As SqlDataReader = PagePrv.GetByEdit(Me)
+                If reader.Read Then
+                    Me.PageID = reader("PageID").ToString
+                    Me.PageTitle = reader("PageTitle").ToString
+                    Me.PageTitleNone = reader("PageTitleNone").ToString
+                    Me.Status = util.ConvertIntToBool(Integer.Parse(reader("Status").ToString))
+                    Me.CommentsEnabled = Boolean.Parse(reader("CommentsEnabled").ToString)
+                    Me.ViewCount = Integer.Parse(reader("ViewCount").ToString)
+                    Me.CreatedDate = DateTime.Parse(reader("CreatedDate").ToString)
+                    Me.ReleaseDate = DateTime.Parse(reader("ReleaseDate").ToString)
+                    Me.PagePath = reader("PagePath").ToString
+                    Me.PostVisible = Integer.Parse(reader("PostVisible").ToString)
+                    Me.PagePassword = reader("PagePassword").ToString
+                    Dim xmlPath As String = Configs.PageFile & "ListFile/" & Year(Me.CreatedDate).ToString & "/" & Month(Me.CreatedDate).ToString & "/" & Day(Me.CreatedDate).ToString & "/" & Me.PageID & ".xml"
+                    If File.Exists(xmlPath) Then
+                        Dim doc As New XmlDocument
+                        doc.XmlResolver = Nothing
+                        doc.Load(xmlPath)
+                        Dim nodeList As XmlNodeList = doc.SelectNodes("Pages/Page")
+                        Dim node As XmlNode
+                        node = nodeList.Item(0).SelectSingleNode("Body")
+                        Me.Body = node.InnerText
+                    End If
                 End If
-            End If
-            reader.Close()
+            End Using
         Catch ex As Exception
         End Try
     End Sub
