@@ -187,11 +187,11 @@ Public Class AdminClass
   ''' </summary>
   Public Function GetNewPassword() As String
     Dim result As String = ""
-    Dim Miou As New RandomStrings
+    Dim generator As New RandomStrings
     Try
       ' The password is generated before the lookup, so the ResetPassword call below stores this
       ' same value.
-      Password = Miou.GenerateRandomString(6)
+      Password = generator.GenerateRandomString(6)
       Dim Rd As SqlClient.SqlDataReader = objAdminPrv.GetUserByEmail(Me)
       If Rd.Read Then
         Me.UserID = CInt(Rd("UserID").ToString)
@@ -208,7 +208,7 @@ Public Class AdminClass
     Catch ex As Exception
 
     Finally
-      Miou = Nothing
+      generator = Nothing
     End Try
     Return result
   End Function

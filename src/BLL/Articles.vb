@@ -612,26 +612,26 @@ Namespace BLL
 
 
         Public Sub WriteArchive()
-            Dim f As Boolean = True
-            Dim c As String = ""
+            Dim isFirst As Boolean = True
+            Dim lastYear As String = ""
             Dim s As New StringBuilder
             s.Append("<div class=""otherBox fl""><h3>Lưu trữ</h3><div class=""hr fl"">&nbsp;</div><div class=""content-box archive""><ul>")
             Dim p As SqlDataReader = ArticlePrv.GetArchive()
-            Dim n As String
-            Dim y As String
+            Dim month As String
+            Dim year As String
             While p.Read()
-                n = Left(Right("00" & p("Name").ToString, 7), 2)
-                y = Right(Right("00" & p("Name").ToString, 7), 4)
-                If f = True Then
-                    s.Append("<li class=""isYear"">Năm ").Append(y).Append("</li>")
-                ElseIf (Integer.Parse(y) <> Integer.Parse(c)) Then
-                    s.Append("<li class=""isYear"">Năm ").Append(y).Append("</li>")
+                month = Left(Right("00" & p("Name").ToString, 7), 2)
+                year = Right(Right("00" & p("Name").ToString, 7), 4)
+                If isFirst = True Then
+                    s.Append("<li class=""isYear"">Năm ").Append(year).Append("</li>")
+                ElseIf (Integer.Parse(year) <> Integer.Parse(lastYear)) Then
+                    s.Append("<li class=""isYear"">Năm ").Append(year).Append("</li>")
                 End If
                 s.Append("<li>")
-                s.Append("     <a href=""/").Append(y).Append("/").Append(n).Append(""" title=""Xem bài viết trong thán ").Append(n).Append(" năm ").Append(y).Append(""">Tháng " & n & " (").Append(p("value").ToString).Append(" bài)</a>")
+                s.Append("     <a href=""/").Append(year).Append("/").Append(month).Append(""" title=""Xem bài viết trong thán ").Append(month).Append(" năm ").Append(year).Append(""">Tháng " & month & " (").Append(p("value").ToString).Append(" bài)</a>")
                 s.Append("</li>")
-                c = y
-                f = False
+                lastYear = year
+                isFirst = False
             End While
             p.Close()
             s.Append("</ul></div></div>")

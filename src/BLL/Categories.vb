@@ -178,8 +178,8 @@ Public Class Categories
             str.Append("</div>")
             If (selectedID <> "") Then
                 str.Append("<script language=""javascript"" type=""text/javascript"">")
-                Dim rSeleted() As String = Regex.Split(selectedID, ",")
-                For Each item As String In rSeleted
+                Dim selectedIDs() As String = Regex.Split(selectedID, ",")
+                For Each item As String In selectedIDs
                     If (item <> "") Then str.Append("gmobj(""cboCategory" & item & """).checked = true;")
                 Next
 

@@ -117,7 +117,7 @@ Public Class Comments
         Return HttpUtility.HtmlAttributeEncode(url)
     End Function
     Public Function WriteAricleComment(ByVal TypeComment As Integer, Optional ByVal ArticleID As String = "") As Integer
-        Dim ArticleID2 As String = ""
+        Dim ownerID As String = ""
         Dim CommentText As New System.Text.StringBuilder
         Dim i As Integer = 0
         Dim CommentID As Integer = 1
@@ -136,7 +136,7 @@ Public Class Comments
                         Me.AddedByURL = dr("AddedByURL").ToString
                         Me.ArticlePath = dr("ArticlePath").ToString
                         Me.ArticleTitle = dr("Title").ToString
-                        ArticleID2 = dr("ArticlesId").ToString
+                        ownerID = dr("ArticlesId").ToString
                         CommentText.Append("<li id=""Comments_" & CommentID & """>")
                         Dim linkUrl As String = CommenterLink(AddedByURL)
                         If (linkUrl = "") Then
@@ -156,7 +156,7 @@ Public Class Comments
                     End While
                 Else
                     CommentText.Append("")
-                    ArticleID2 = ArticleID
+                    ownerID = ArticleID
                 End If
                 dr.Close()
             ElseIf (TypeComment = 1) Then
@@ -172,7 +172,7 @@ Public Class Comments
                         Me.AddedByURL = dr("AddedByURL").ToString
                         Me.PagePath = dr("PagePath").ToString
                         Me.PageTitle = dr("PageTitle").ToString
-                        ArticleID2 = dr("PageID").ToString
+                        ownerID = dr("PageID").ToString
                         CommentText.Append("<li id=""Comments_" & CommentID & """>")
                         Dim linkUrl As String = CommenterLink(AddedByURL)
                         If (linkUrl = "") Then
@@ -192,7 +192,7 @@ Public Class Comments
                     End While
                 Else
                     CommentText.Append("")
-                    ArticleID2 = ArticleID
+                    ownerID = ArticleID
                 End If
                 dr.Close()
             End If
@@ -200,7 +200,7 @@ Public Class Comments
             strContent.Append("<ol class=""CommentList"">")
             strContent.Append(CommentText.ToString)
             strContent.Append("</ol>")
-            Dim st As String = Configs.CommentFile & "Comments_" & ArticleID2 & ".htm"
+            Dim st As String = Configs.CommentFile & "Comments_" & ownerID & ".htm"
             If (CommentText.ToString.Length < 1) Then
                 util.DeleteFile(st)
             Else

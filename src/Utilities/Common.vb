@@ -212,22 +212,22 @@ Public Class Common
             If m = 0 Then Exit While
             j = InStr(m, iStr, ";", CompareMethod.Text)
             If j <> 0 Then
-                Dim _String As String
+                Dim entity As String
                 If Mid(iStr, m + 1, 1) = "#" Then
-                    _String = Mid(iStr, m + 2, j - m - 2)
-                    If IsNumeric(_String) Then
-                        Select Case _String
+                    entity = Mid(iStr, m + 2, j - m - 2)
+                    If IsNumeric(entity) Then
+                        Select Case entity
                             Case "208"
                                 iStr = Left(iStr, m - 1) & "Đ" & Mid(iStr, j + 1)
                             Case "462"
                                 iStr = Left(iStr, m - 1) & "ă" & Mid(iStr, j + 1)
                             Case Else
-                                iStr = Left(iStr, m - 1) & If(CLng(_String) > 65535, Char.ConvertFromUtf32(CInt(_String)), ChrW(CLng(_String))) & Mid(iStr, j + 1)
+                                iStr = Left(iStr, m - 1) & If(CLng(entity) > 65535, Char.ConvertFromUtf32(CInt(entity)), ChrW(CLng(entity))) & Mid(iStr, j + 1)
                         End Select
                     End If
                 Else
-                    _String = Mid(iStr, m + 1, j - m - 1)
-                    Select Case _String
+                    entity = Mid(iStr, m + 1, j - m - 1)
+                    Select Case entity
                         Case "quot"
                             iStr = Left(iStr, m - 1) & """" & Mid(iStr, j + 1)
                         Case "amp"
