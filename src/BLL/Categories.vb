@@ -224,7 +224,7 @@ Public Class Categories
             str.Append("<ul>")
             str.Append("     <li class=""first""><a href=""/"">" & Home & "</a></li>")
             Using db As New FenlaRenDataContext
-                Dim query = From c In db.ArticleCategories Where (c.CatID = _CatID Or (c.CatID = _SubCat And c.SiteID = CDbl(Configs.SiteID))) Order By c.SubCat Select c.CatID, c.Title, c.TitleNone, c.SubCat
+                Dim query = From c In db.ArticleCategories Where (c.CatID = _CatID Or (c.CatID = _SubCat And c.SiteID = CInt(Configs.SiteID))) Order By c.SubCat Select c.CatID, c.Title, c.TitleNone, c.SubCat
                 For Each t In query
                     If _CatID = t.CatID Then
                         str.Append("<li>" & HttpUtility.HtmlEncode(t.Title) & "</li>")
