@@ -293,8 +293,7 @@ Namespace DAL
             Dim Prams(1) As SqlParameter
             Prams(0) = New SqlParameter("@SiteID", SqlDbType.Int, 4)
             Prams(0).Value = Configs.SiteID
-            ' VB names are case-insensitive, so prams and Prams are the same array.
-            Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "Melnovel_PostCount_GetAll", prams)
+            Return SqlHelper.ExecuteReader(strConn, CommandType.StoredProcedure, "Melnovel_PostCount_GetAll", Prams)
         End Function
 
         Public Function GetTop20NoCat() As SqlDataReader
