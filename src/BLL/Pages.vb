@@ -14,7 +14,7 @@ Public Class Pages
     Private _PageID As String
     Private _PageTitle As String
     Private _PageTitleNone As String
-    Private _Status As Integer
+    Private _Status As Boolean
     Private _CommentsEnabled As Boolean
     Private _ViewCount As Integer
     Private _CreatedDate As DateTime
@@ -173,7 +173,7 @@ Public Class Pages
         PagePrv.UpdateArticlePath(Me)
     End Sub
 #End Region
-#Region "Article - UpdateViewCount - String"
+#Region "Page - UpdateViewCount - String"
     Public Sub UpdateViewCount()
         PagePrv.UpdateViewCount(Me)
     End Sub
@@ -183,7 +183,7 @@ Public Class Pages
         Return PagePrv.GetAll
     End Function
 #End Region
-#Region "Article - GetSingleEdit - String"
+#Region "Page - GetByEdit - String"
     Public Sub GetByEdit()
         Try
             Using reader As SqlDataReader = PagePrv.GetByEdit(Me)
@@ -237,7 +237,7 @@ Public Class Pages
         End Try
     End Sub
 #End Region
-#Region "Article - WriteTop10Last"
+#Region "Page - WriteTop10Last"
     Public Sub WriteTop10Last()
         Dim stb As New StringBuilder()
         Try
@@ -258,7 +258,7 @@ Public Class Pages
         End Try
     End Sub
 #End Region
-#Region "Article - ReadXmlById"
+#Region "Page - ReadXmlById"
     Public Sub ReadXmlById(ByVal dYear As String, ByVal dMonth As String, ByVal dDay As String, ByVal PageID As String)
         Try
             Select Case dDay
@@ -315,7 +315,7 @@ Public Class Pages
         End Try
     End Sub
 #End Region
-#Region "Article - ReadTop10Last"
+#Region "Page - ReadTop10Last"
     Public Function ReadTop10Last() As String
         Dim result As String = ""
         Try
