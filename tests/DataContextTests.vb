@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-' FenlaRenDataContext (job 20) and Categories.WriteCat, on rows the site's BLL classes create.
+' FenlaRenDataContext and Categories.WriteCat, on rows the site's BLL classes create.
 Public Class DataContextTests
     Private Shared ReadOnly Key As String = Guid.NewGuid().ToString("N").Substring(0, 8)
     ' A year no other test uses, for the archive and the month counts.
